@@ -400,7 +400,7 @@ Module JK_CDNXL
         Dim Rok As Integer = Year(_Data)
         ' Counts days from 1800-12-28 by rebuilding the date from 2000-01-01 and adding day-1. So
         ' 1800-12-28 gives 0 and 1800-12-29 gives 1.
-        Dim XL_Data = DateDiff(DateInterval.Day, "1800-12-28", DateAdd(DateInterval.Month, Month(_Data) - 1, DateAdd(DateInterval.Year, Rok - 2000, "2000-01-01"))) + _Data.Day - 1
+        Dim XL_Data = DateDiff(DateInterval.Day, #12/28/1800#, DateAdd(DateInterval.Month, Month(_Data) - 1, DateAdd(DateInterval.Year, Rok - 2000, #1/1/2000#))) + _Data.Day - 1
         Return XL_Data
     End Function
 

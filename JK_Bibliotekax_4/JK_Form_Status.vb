@@ -1,0 +1,2 @@
+Public Class JK_Form_Status
+End Class

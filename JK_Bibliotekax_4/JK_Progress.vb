@@ -1,0 +1,2 @@
+Public Class JK_Progress
+End Class
