@@ -123,6 +123,8 @@ Public Class Form1
                 ComboBox_Importuj_Do_Firmy.Items.Add(r.Item("Baz_Nazwa") & ";" & r.Item("Baz_NazwaBazy"))
                 My.Application.DoEvents()
             Next r
+            ' As above, the first database is selected, which opens its connection.
+            If ComboBox_Importuj_Do_Firmy.Items.Count > 0 Then ComboBox_Importuj_Do_Firmy.SelectedIndex = 0
             JK_Progres_Ukryj(JK_Progres)
         End If
         My.Application.DoEvents()
