@@ -117,17 +117,18 @@ Public Class Testy_Zadan
         ' The first row: 15-mar-21, due 29-mar-21; net 100, VAT 23.
         Dim dokument As String = log.First(Function(l) l.StartsWith("XLNowyDokument"))
         Assert.Contains("Typ=2033 ", dokument)
-        Assert.Contains("Rejestr=ZAK Akronim=HURTOWNIA Data=80900 DataSpr=80900 DataVat=80900 RokVAT=2021 MiesiacVAT=3 Termin=80914 ", dokument)
+        Assert.Contains("Rejestr=ZAK Akronim=HURTOWNIA Data=80431 DataSpr=80431 DataVat=80431 RokVAT=2021 MiesiacVAT=3 Termin=80445 ", dokument)
         Assert.Contains("DokumentObcy=FV/1/21 Forma=10 Opis=Dokument pochodzący z pliku: ", dokument)
         Assert.Contains("StawkaPod=2300 FlagaVat=1 Rozliczac=1 DeklMiesiac=3 DeklRok=2021 FlagaNB=N Wartosc=100 WartoscVat=23", log.First(Function(l) l.StartsWith("XLDodajVAT")))
+        Assert.Contains("NazwaPola=MaxDniPoTerminie Wartosc=999 ", log.First(Function(l) l.StartsWith("XLZmienPoleKntSQL") And l.Contains("MaxDniPo")))
         ' The new contractor, with no Adres column set.
-        Assert.Contains("Akronim=9876543210 NipE=9876543210 Nazwa1=Przedsiębiorstwo Handlowo-Usługowe Kowalski i Wspól Nazwa2=nicy Spółka Jawna Oddział w Krakowie przy ulicy Dł Nazwa3=ugiej KodP=brak Miasto=brak Ulica=brak", log.First(Function(l) l.StartsWith("XLNowyKontrahent")))
+        Assert.Contains("Akronim=9876543210 NipE=9876543210 Nazwa1=Przedsiębiorstwo Handlowo-Usługowe Kowalski i Wspó Nazwa2=lnicy Spółka Jawna Oddział w Krakowie przy ulicy D Nazwa3=ługiej KodP=brak Miasto=brak Ulica=brak", log.First(Function(l) l.StartsWith("XLNowyKontrahent")))
         ' The row with net 0 gets no VAT entry: its close is refused and it is deleted.
         Assert.Equal(9, log.Count(Function(l) l.StartsWith("XLDodajVAT")))
         Dim zamkniecia() As String = log.Where(Function(l) l.StartsWith("XLZamknijDokument")).ToArray()
         Assert.Equal(11, zamkniecia.Length)
         Assert.Contains("Tryb=-1", zamkniecia(5))
-        Assert.Contains("Nie można zatwierdzić dokumentu bez elementów", Log_Statusu())
+        Assert.Contains("Błąd: Nie można zatwierdzić dokumentu bez elementów", Log_Statusu())
         Assert.Contains("Skasowano błędny dokument.", Log_Statusu())
         Assert.Equal(9, Log_Statusu().Count(Function(l) l = "Zapisano dokument."))
         Assert.StartsWith("XLLogout", log.Last())
