@@ -38,6 +38,8 @@ Public Module Srodowisko
             Rejestr_Zapisz(wszystkie(i), wszystkie(i + 1), False)
         Next
         File.Delete(Path.Combine(Folder_XL, "cdn_api.log"))
+        ' As the login sets it, for the tests that call the API without one.
+        Environment.CurrentDirectory = Folder_XL
     End Sub
 
     ' A new default instance of Form1, shown as the program shows it; the licence number is set
