@@ -70,7 +70,9 @@ Public Class OleDbDataAdapter
                 Next
             End If
             Dim kolumny As New List(Of Integer)
-            For Each pole As Match In Regex.Matches(zapytanie.Groups(3).Value, "\[([^\]]+)\]\s+as\s+\[([^\]]+)\]", RegexOptions.IgnoreCase)
+            For Each wyrazenie As String In zapytanie.Groups(3).Value.Split(","c)
+                Dim pole As Match = Regex.Match(wyrazenie, "^\s*\[([^\]]+)\]\s+as\s+\[([^\]]+)\]\s*$", RegexOptions.IgnoreCase)
+                If Not pole.Success Then Throw New ArgumentException("Błąd składni w wyrażeniu '" & wyrazenie.Trim & "'.")
                 Dim indeks As Integer = naglowki.IndexOf(pole.Groups(1).Value.Trim.ToUpperInvariant)
                 If indeks < 0 Then Throw New ArgumentException("Nie znaleziono kolumny '" & pole.Groups(1).Value & "' w arkuszu '" & arkusz & "$'.")
                 kolumny.Add(indeks)
