@@ -6,7 +6,6 @@ Public Class Form_Opcje
         For Each nazwa As String In _Parametry_Polaczenia
             DGV.Rows.Add(nazwa, Rejestr_Odczytaj(nazwa, False))
         Next
-        If DGV_Par_Dodatkowe Is Nothing Then Exit Sub
         For Each par() As String In DGV_Par_Dodatkowe
             DGV.Rows.Add(par(0), Rejestr_Odczytaj(par(0), False))
         Next

@@ -13,7 +13,10 @@ Public Module JK_Rejestry
 
     ' The saved value, else the default from DGV_Par_Dodatkowe, else "".
     Public Function Rejestr_Odczytaj(nazwa As String, _Szyfrowane As Boolean) As String
-        Dim wartosc As Object = Klucz().GetValue(nazwa)
+        Dim wartosc As Object
+        Using klucz_rejestru As RegistryKey = Klucz()
+            wartosc = klucz_rejestru.GetValue(nazwa)
+        End Using
         If wartosc Is Nothing And DGV_Par_Dodatkowe IsNot Nothing Then
             For Each par() As String In DGV_Par_Dodatkowe
                 If par(0) = nazwa Then Return par(1)
@@ -24,6 +27,8 @@ Public Module JK_Rejestry
     End Function
 
     Public Sub Rejestr_Zapisz(nazwa As String, wartosc As String, _Szyfrowane As Boolean)
-        Klucz().SetValue(nazwa, If(_Szyfrowane, JK_Kr(wartosc, True, ""), wartosc & ""))
+        Using klucz_rejestru As RegistryKey = Klucz()
+            klucz_rejestru.SetValue(nazwa, If(_Szyfrowane, JK_Kr(wartosc, True, ""), wartosc & ""))
+        End Using
     End Sub
 End Module
