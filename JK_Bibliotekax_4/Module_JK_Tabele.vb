@@ -58,9 +58,10 @@ Public Module Module_JK_Tabele
 
     ''' <summary>
     ''' Runs "SELECT fields FROM table [WHERE where] [ORDER BY order]" on the configuration
-    ''' connection (_Konfiguracja) or on Connection_Baza. An error is reported and gives an empty table.
+    ''' connection (_Konfiguracja) or on Connection_Baza, with the values of the parameters named
+    ''' in it. An error is reported and gives an empty table.
     ''' </summary>
-    Public Function Tabela_Select(pola As String, tabela As String, warunek As String, sortowanie As String, _Konfiguracja As Boolean, timeout As Integer) As DataTable
+    Public Function Tabela_Select(pola As String, tabela As String, warunek As String, sortowanie As String, _Konfiguracja As Boolean, timeout As Integer, ParamArray parametry() As SqlParameter) As DataTable
         Dim wynik As New DataTable
         Dim polecenie As String = "SELECT " & pola & " FROM " & tabela
         If warunek.Trim <> "" Then polecenie &= " WHERE " & warunek
@@ -68,6 +69,7 @@ Public Module Module_JK_Tabele
         Try
             Using cmd As New SqlCommand(polecenie, If(_Konfiguracja, Connection_Konfiguracja, Connection_Baza))
                 If timeout > 0 Then cmd.CommandTimeout = timeout
+                cmd.Parameters.AddRange(parametry)
                 Using da As New SqlDataAdapter(cmd)
                     da.Fill(wynik)
                 End Using

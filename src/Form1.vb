@@ -54,7 +54,7 @@ Public Class Form1
 
         ' If several companies share the configured name, the one with the highest Frm_GidNumer is
         ' used. With no match, NIP and the Gid values keep what they held before.
-        Dim DataTable_Firmy As DataTable = Tabela_Select(" top(1) Frm_GidFirma, Frm_GidNumer, Frm_NIP", "CDN.Firma", "(Frm_Nazwa1 = '" & JK_Rejestry.Rejestr_Odczytaj("Nazwa firmy", False).ToString & "')", " Frm_GidNumer DESC", False, 0)
+        Dim DataTable_Firmy As DataTable = Tabela_Select(" top(1) Frm_GidFirma, Frm_GidNumer, Frm_NIP", "CDN.Firma", "(Frm_Nazwa1 = @Nazwa_Firmy)", " Frm_GidNumer DESC", False, 0, New SqlClient.SqlParameter("@Nazwa_Firmy", JK_Rejestry.Rejestr_Odczytaj("Nazwa firmy", False).ToString))
         If DataTable_Firmy.Rows.Count > 0 Then
             ' Dashes and spaces are removed, e.g. "123-456-78-90" becomes "1234567890".
             JK_Rejestry.Rejestr_Zapisz("NIP", Replace(Replace(DataTable_Firmy.Rows(0).Item("Frm_NIP"), "-", ""), " ", ""), False)
@@ -229,15 +229,17 @@ Public Class Form1
                 ' The demo version reads only the first 10 rows. The sheet name gets the "$"
                 ' suffix that the OLE DB Excel provider needs to address a whole worksheet.
                 x = "SELECT " & IIf(demo = True, " TOP  10 ", "") & xfields & "    FROM [" & JK_Rejestry.Rejestr_Odczytaj("Nazwa arkusza", False).ToString.Trim & "$] "
-                Dim oConE As New OleDbConnection(sCon)
-                oConE.Open()
-                Dim oCmdSelect As New OleDbCommand(x, oConE)
-                Dim oDA As New OleDbDataAdapter(oCmdSelect)
-                oDA.Fill(JK_CDNXL._DataTable)
-                oDA.Dispose()
-                oCmdSelect.Dispose()
-                oConE.Close()
-                oConE.Dispose()
+                ' Using closes the connection, and with it the file, also when the fill throws.
+                Using oConE As New OleDbConnection(sCon)
+                    oConE.Open()
+                    Dim oCmdSelect As New OleDbCommand(x, oConE)
+                    Dim oDA As New OleDbDataAdapter(oCmdSelect)
+                    oDA.Fill(JK_CDNXL._DataTable)
+                    oDA.Dispose()
+                    oCmdSelect.Dispose()
+                    oConE.Close()
+                    oConE.Dispose()
+                End Using
                 oo()
                 Button_Zapisz.Text = "Rozpocznij import, liczba pozycji dokumentów: " & JK_CDNXL._DataTable.Rows.Count
                 Button_Zapisz.Refresh()

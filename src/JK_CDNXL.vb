@@ -30,38 +30,46 @@ Module JK_CDNXL
             '================================================================================
 
             For Each _Wiersz_DataTable As DataRow In _DataTable.Rows
-                Dim wynik As Integer
+                ' -1 until this row's document is made, so a failure does not touch an earlier one.
+                Dim wynik As Integer = -1
+                ' A row that throws (an empty amount, a date that does not parse) is reported and
+                ' skipped, and its document deleted, so the other rows and the logout still run.
+                Try
 
-                ' Must run before the header is built: it sets Kontrahent_Akronim, which links the
-                ' document to the contractor. The returned ID itself is only checked for -1.
-                Dim IDKontrahenta As Integer = JK_XLOddajKontrahenta(_Wiersz_DataTable)
-                ' -1 comes from a failed creation and skips the row without a status message.
-                If Not IDKontrahenta = -1 Then
-                    Module_Form_Status.Form_Status_Dodaj_Opis("Wybrany kontrahent: " & Kontrahent_Akronim, False)
-                    wynik = JK_XLDodajDokumentRejestruVAT(_Wiersz_DataTable)
+                    ' Must run before the header is built: it sets Kontrahent_Akronim, which links the
+                    ' document to the contractor. The returned ID itself is only checked for -1.
+                    Dim IDKontrahenta As Integer = JK_XLOddajKontrahenta(_Wiersz_DataTable)
+                    ' -1 comes from a failed creation, already reported, and skips the row.
+                    If Not IDKontrahenta = -1 Then
+                        Module_Form_Status.Form_Status_Dodaj_Opis("Wybrany kontrahent: " & Kontrahent_Akronim, False)
+                        wynik = JK_XLDodajDokumentRejestruVAT(_Wiersz_DataTable)
 
-                    ' wynik is the new GIDNumer or a negated API error. Entries, closing and
-                    ' deletion all use IDDokumentu, not wynik.
-                    If wynik > -1 Then
-                        If JK_XLDodajPozycjeDokumentRejestruVAT(IDDokumentu, _Wiersz_DataTable) Then
-                            Dim Temp As Boolean = JK_XLZamknijDokumentRejestruVAT()
-                            ' A document that cannot be closed is deleted, so no unclosed document
-                            ' from this row is left behind.
-                            If Not Temp Then  'czy udało sie zamknąć dokument....
+                        ' wynik is the new GIDNumer or a negative API error. Entries, closing and
+                        ' deletion all use IDDokumentu, not wynik.
+                        If wynik > -1 Then
+                            If JK_XLDodajPozycjeDokumentRejestruVAT(IDDokumentu, _Wiersz_DataTable) Then
+                                Dim Temp As Boolean = JK_XLZamknijDokumentRejestruVAT()
+                                ' A document that cannot be closed is deleted, so no unclosed document
+                                ' from this row is left behind.
+                                If Not Temp Then  'czy udało sie zamknąć dokument....
 
-                                JK_XLKasujDokumentRejestruVAT(IDDokumentu)
+                                    JK_XLKasujDokumentRejestruVAT(IDDokumentu)
+                                End If
+                            Else
+                                JK_XLKasujDokumentRejestruVAT(IDDokumentu) 'kasowanie fatury jeśli bład dodawania elementów do dokum
                             End If
                         Else
-                            JK_XLKasujDokumentRejestruVAT(IDDokumentu) 'kasowanie fatury jeśli bład dodawania elementów do dokum
+                            ' The original API code, still held in Wynik_XL.
+                            Module_Form_Status.Form_Status_Dodaj_Opis("#CBłąd: " & Wynik_XL.ToString, False)
+                            JK_XLKasujDokumentRejestruVAT(IDDokumentu)  'kasowanie fatury jeśli bład dodawania dokumentu
                         End If
-                    Else
-                        ' Negated back to show the original API code.
-                        Module_Form_Status.Form_Status_Dodaj_Opis("#CBłąd: " & (wynik * -1).ToString, False)
-                        JK_XLKasujDokumentRejestruVAT(IDDokumentu)  'kasowanie fatury jeśli bład dodawania dokumentu
+
                     End If
 
-                End If
-
+                Catch ex As Exception
+                    Module_Form_Status.Form_Status_Dodaj_Opis("#CBłąd: " & ex.Message, False)
+                    If wynik > -1 Then JK_XLKasujDokumentRejestruVAT(IDDokumentu)
+                End Try
             Next
             ' Logout only follows a successful login.
             Wyloguj_XL()
@@ -125,8 +133,9 @@ Module JK_CDNXL
         Wynik_XL = cdn_api.cdn_api.XLNowyDokument(Sesja_XL, IDDokumentu, DokumentInfo)
 
         If (Wynik_XL <> 0) Then
-            ' Negated so the caller can tell a failure from a GIDNumer by its sign.
-            Return Wynik_XL * -1
+            ' Made negative so the caller can tell a failure from a GIDNumer by its sign; a negative
+            ' code such as -1 stays negative.
+            Return -Math.Abs(Wynik_XL)
         Else
             Return DokumentInfo.GIDNumer
         End If
@@ -487,7 +496,7 @@ Module JK_CDNXL
     End Function
     Public Function JK_XLDodajKontrahenta(pom_tab_TraNag_row As DataRow) As Integer
 
-        ' Default result, returned if any step throws.
+        ' Default result, returned if any step throws or the API refuses the contractor.
         JK_XLDodajKontrahenta = -1
 
         Try
@@ -574,6 +583,10 @@ Module JK_CDNXL
 
             End With
             Wynik_XL = cdn_api.cdn_api.XLNowyKontrahent(Sesja_XL, ID_Kontrahenta, ObjInfo)
+            If Wynik_XL <> 0 Then
+                Module_Form_Status.Form_Status_Dodaj_Opis("#CBłąd dodawania kontrahenta: " & Wynik_XL, False)
+                Return -1
+            End If
             Module_Form_Status.Form_Status_Dodaj_Opis("#PDodano kontrahenta: [" & ObjInfo.Akronim & "] " & ObjInfo.Nazwa1, False)
             Return ID_Kontrahenta
 

@@ -50,6 +50,15 @@ Public Class Testy_Regul
         Assert.Equal({"StawkaPod=2300", "StawkaPod=800", "StawkaPod=2300"}, Log_API().Select(Function(l) l.Split(" "c)(3)))
     End Sub
 
+    ' Without a session the API refuses the contractor (-1) and the document (a negative code).
+    <Fact>
+    Public Sub Odmowa_API_nie_jest_sukcesem()
+        Nowy_Form1(0)
+        JK_CDNXL.Sesja_XL = 0
+        Assert.Equal(-1, JK_CDNXL.JK_XLDodajKontrahenta(Wiersz("1111111111", "Nowy")))
+        Assert.Equal(-1, JK_CDNXL.JK_XLDodajDokumentRejestruVAT(Wiersz("", "", "", "15-mar-21", "", "100", "123", "29-mar-21")))
+    End Sub
+
     <Fact>
     Public Sub Ustawienie_domyslne_zapisane_i_nieznane()
         Nowy_Form1(0, "Rejestr VAT", "ZAK")

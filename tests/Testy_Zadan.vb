@@ -11,6 +11,9 @@ Public Class Testy_Zadan
         Assert.EndsWith("12345", JK_Kr(JK_Kr(Rejestr_Odczytaj("Parametry2", False), False, ""), False, ""))
         Assert.Equal("Import VAT XL [DEMO ver." & Reflection.Assembly.GetEntryAssembly.GetName.Version.ToString & "]", f.Text)
         Assert.Equal({"NIP", "Nazwa", "numer", "data_wystaw", "", "netto", "brutto", "termin"}, {f.k1, f.k2, f.k3, f.k4, f.k5, f.k6, f.k7, f.k8})
+        ' A company name with an apostrophe.
+        Nowy_Form1(0, "Nazwa firmy", "Bar 'Pod Lipą'")
+        Assert.Equal(3, JK_CDNXL.GidNumer_XL)
     End Sub
 
     <Theory>
@@ -131,6 +134,14 @@ Public Class Testy_Zadan
         Assert.Contains("Błąd: Nie można zatwierdzić dokumentu bez elementów", Log_Statusu())
         Assert.Contains("Skasowano błędny dokument.", Log_Statusu())
         Assert.Equal(9, Log_Statusu().Count(Function(l) l = "Zapisano dokument."))
+        Assert.StartsWith("XLLogout", log.Last())
+        ' A row with an empty amount: its document is deleted, the other rows go on, the session ends.
+        JK_CDNXL._DataTable.Rows(0)("#K6") = DBNull.Value
+        File.Delete(Path.Combine(Folder_XL, "cdn_api.log"))
+        f.Button_Zapisz.PerformClick()
+        log = Log_API()
+        Assert.Contains("Tryb=-1", log.First(Function(l) l.StartsWith("XLZamknijDokument")))
+        Assert.Equal(10, log.Count(Function(l) l.StartsWith("XLNowyDokument")))
         Assert.StartsWith("XLLogout", log.Last())
     End Sub
 

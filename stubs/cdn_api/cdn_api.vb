@@ -7,6 +7,8 @@ Public Class cdn_api
     Private Shared _Licznik As Integer = 0
     ' The open documents and how many VAT entries and lines each has.
     Private Shared _Dokumenty As New Dictionary(Of Integer, Integer)
+    ' The sessions opened by XLLogin and not yet closed; a call in any other answers -1.
+    Private Shared _Sesje As New HashSet(Of Integer)
 
     Private Shared Sub Loguj(nazwa As String, ParamArray dane() As Object)
         Dim linia As String = nazwa
@@ -28,16 +30,18 @@ Public Class cdn_api
         If String.IsNullOrEmpty(info.OpeIdent) Then Return 1
         _Licznik += 1
         sesja = _Licznik
+        _Sesje.Add(sesja)
         Return 0
     End Function
 
     Public Shared Function XLLogout(sesja As Integer) As Integer
         Loguj("XLLogout", sesja)
-        Return 0
+        Return If(_Sesje.Remove(sesja), 0, -1)
     End Function
 
     Public Shared Function XLNowyKontrahent(sesja As Integer, ByRef id As Integer, info As XLKontrahentInfo_20210) As Integer
         Loguj("XLNowyKontrahent", sesja, info)
+        If Not _Sesje.Contains(sesja) Then Return -1
         _Licznik += 1
         id = _Licznik
         Return 0
@@ -60,6 +64,7 @@ Public Class cdn_api
 
     Public Shared Function XLNowyDokument(sesja As Integer, ByRef id As Integer, info As XLDokumentNagInfo_20210) As Integer
         Loguj("XLNowyDokument", sesja, info)
+        If Not _Sesje.Contains(sesja) Then Return -1
         _Licznik += 1
         id = _Licznik
         info.GIDNumer = id
