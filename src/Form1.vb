@@ -237,8 +237,6 @@ Public Class Form1
                     oDA.Fill(JK_CDNXL._DataTable)
                     oDA.Dispose()
                     oCmdSelect.Dispose()
-                    oConE.Close()
-                    oConE.Dispose()
                 End Using
                 oo()
                 Button_Zapisz.Text = "Rozpocznij import, liczba pozycji dokumentów: " & JK_CDNXL._DataTable.Rows.Count
