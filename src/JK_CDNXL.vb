@@ -257,7 +257,7 @@ Module JK_CDNXL
         data_zakupu = Mid(data_zakupu, 1, 7) & "20" & Mid(data_zakupu, 8)
 
 
-        ' The second value is the text of #k7 minus #k6, converted implicitly. Dots become commas
+        ' The VAT value is the text of #k7 minus #k6, converted implicitly. Dots become commas
         ' so both parse as decimals under a comma-separator culture; an empty cell throws here.
         ' The description is always empty, so this caller only ever takes the VAT-entry path.
         _Pozycja_OK = dodaj_Poz(GIDNumer, pom_tab_TraNag_row.Item("#k6").ToString.Replace(".", ","), pom_tab_TraNag_row.Item("#k7").ToString.Replace(".", ",") - pom_tab_TraNag_row.Item("#k6").ToString.Replace(".", ","), "", data_zakupu)
@@ -267,20 +267,20 @@ Module JK_CDNXL
 
     End Function
 
-    Private Function dodaj_Poz(GIDNumer As Integer, _Val1 As Double, _Val2 As Double, _Val3 As String, _Data As DateTime) As Boolean
+    Private Function dodaj_Poz(GIDNumer As Integer, _Wartosc As Double, _Wartosc_VAT As Double, _Opis As String, _Data As DateTime) As Boolean
         Dim _Pozycja_OK As Boolean = True
-        ' A zero first value adds nothing and still returns True, so the document goes on to
+        ' A zero net value adds nothing and still returns True, so the document goes on to
         ' closing with no entries.
-        If _Val1 <> 0 Then
-            If _Val3.Trim = "" Then  'Gdy bez opisu
+        If _Wartosc <> 0 Then
+            If _Opis.Trim = "" Then  'Gdy bez opisu
                 Dim VatInfo As New XLVatInfo_20210
                 With VatInfo
                     .Wersja = Wersja_API_XL
-                    If _Val2 <> 0 Then
+                    If _Wartosc_VAT <> 0 Then
                         ' The rate is the VAT/net ratio as a whole percent, stored times 100 and
                         ' rounded away from zero. Net 100 with VAT 23 gives 2300; VAT 8.4 gives
                         ' 800; VAT 22.5 gives 2300.
-                        .StawkaPod = 100 * Math.Round(_Val2 * 100 / _Val1, 0, MidpointRounding.AwayFromZero)
+                        .StawkaPod = 100 * Math.Round(_Wartosc_VAT * 100 / _Wartosc, 0, MidpointRounding.AwayFromZero)
                         .FlagaVat = 1
                     Else
                         .StawkaPod = 0
@@ -293,28 +293,28 @@ Module JK_CDNXL
                     .DeklRok = Year(_Data)
 
                     .FlagaNB = "N"
-                    .Wartosc = _Val1
-                    .WartoscVat = _Val2
+                    .Wartosc = _Wartosc
+                    .WartoscVat = _Wartosc_VAT
                 End With
                 Wynik_XL = cdn_api.cdn_api.XLDodajVAT(GIDNumer, VatInfo)
             Else  'Gdy jest opis to zwykła pozycja
                 Dim ElemInfo As New XLDokumentElemInfo_20210
                 With ElemInfo
                     .Wersja = Wersja_API_XL
-                    .TowarNazwa = _Val3
+                    .TowarNazwa = _Opis
                     ' _Czy_Korekta is set to False when the header is built, so these correction
                     ' fields are not filled in this flow.
                     If _Czy_Korekta = True Then
                         .TypKorekty = 1
                         .IloscPrzed = 0
-                        .CenaPrzed = Math.Abs(_Val1)
+                        .CenaPrzed = Math.Abs(_Wartosc)
                     End If
                     ' A description makes an ordinary line with quantity 1 and the absolute value
                     ' as price.
                     .Ilosc = 1
-                    .Cena = Math.Abs(_Val1)
-                    If _Val2 <> 0 Then
-                        .StawkaPod = 100 * Math.Round(_Val2 * 100 / _Val1, 0, MidpointRounding.AwayFromZero)
+                    .Cena = Math.Abs(_Wartosc)
+                    If _Wartosc_VAT <> 0 Then
+                        .StawkaPod = 100 * Math.Round(_Wartosc_VAT * 100 / _Wartosc, 0, MidpointRounding.AwayFromZero)
                         .FlagaVAT = 1
                     Else
                         .StawkaPod = 0
