@@ -48,10 +48,9 @@ Module JK_CDNXL
                         ' deletion all use IDDokumentu, not wynik.
                         If wynik > -1 Then
                             If JK_XLDodajPozycjeDokumentRejestruVAT(IDDokumentu, _Wiersz_DataTable) Then
-                                Dim Temp As Boolean = JK_XLZamknijDokumentRejestruVAT()
                                 ' A document that cannot be closed is deleted, so no unclosed document
                                 ' from this row is left behind.
-                                If Not Temp Then  'czy udało sie zamknąć dokument....
+                                If Not JK_XLZamknijDokumentRejestruVAT() Then  'czy udało sie zamknąć dokument....
 
                                     JK_XLKasujDokumentRejestruVAT(IDDokumentu)
                                 End If
@@ -249,10 +248,6 @@ Module JK_CDNXL
         '-----------------------------------------------------------------------------------
 
 
-        Dim _Pozycja_OK As Boolean = True
-
-        Dim VatInfo As New XLVatInfo_20210
-
         Dim data_zakupu As String = pom_tab_TraNag_row.Item("#K4").ToString
         data_zakupu = Mid(data_zakupu, 1, 7) & "20" & Mid(data_zakupu, 8)
 
@@ -260,9 +255,7 @@ Module JK_CDNXL
         ' The VAT value is the text of #k7 minus #k6, converted implicitly. Dots become commas
         ' so both parse as decimals under a comma-separator culture; an empty cell throws here.
         ' The description is always empty, so this caller only ever takes the VAT-entry path.
-        _Pozycja_OK = dodaj_Poz(GIDNumer, pom_tab_TraNag_row.Item("#k6").ToString.Replace(".", ","), pom_tab_TraNag_row.Item("#k7").ToString.Replace(".", ",") - pom_tab_TraNag_row.Item("#k6").ToString.Replace(".", ","), "", data_zakupu)
-
-        Return _Pozycja_OK
+        Return dodaj_Poz(GIDNumer, pom_tab_TraNag_row.Item("#k6").ToString.Replace(".", ","), pom_tab_TraNag_row.Item("#k7").ToString.Replace(".", ",") - pom_tab_TraNag_row.Item("#k6").ToString.Replace(".", ","), "", data_zakupu)
 
 
     End Function
@@ -348,8 +341,6 @@ Module JK_CDNXL
         Module_Form_Status.Form_Status_Dodaj_Opis("Rozpoczynam logowanie...", False)
 
         Try
-            Dim _Rejestr_Operator As String = JK_Rejestry.Rejestr_Odczytaj("Nakladka_Operator", False)
-            Dim _Rejestr_Haslo As String = JK_Kr(JK_Rejestry.Rejestr_Odczytaj("Nakladka_Haslo", False), False, "")
             ' With a licence number above 0, the database comes from the combo text before the
             ' first ';'. Otherwise it comes from the registry value with "ERPXL_" removed.
             Dim _Nazwa_Bazy As String = IIf(Module_JK_Licencja._Licencja_WersjaNr > 0, Form1.ComboBox_Importuj_Do_Firmy.Text.Split(";")(0), Replace(JK_Rejestry.Rejestr_Odczytaj("Serwer_Baza", False), "ERPXL_", ""))
@@ -409,8 +400,7 @@ Module JK_CDNXL
         Dim Rok As Integer = Year(_Data)
         ' Counts days from 1800-12-28 by rebuilding the date from 2000-01-01 and adding day-1. So
         ' 1800-12-28 gives 0 and 1800-12-29 gives 1.
-        Dim XL_Data = DateDiff(DateInterval.Day, #12/28/1800#, DateAdd(DateInterval.Month, Month(_Data) - 1, DateAdd(DateInterval.Year, Rok - 2000, #1/1/2000#))) + _Data.Day - 1
-        Return XL_Data
+        Return DateDiff(DateInterval.Day, #12/28/1800#, DateAdd(DateInterval.Month, Month(_Data) - 1, DateAdd(DateInterval.Year, Rok - 2000, #1/1/2000#))) + _Data.Day - 1
     End Function
 
 #Region "Kontrahent"
@@ -453,7 +443,6 @@ Module JK_CDNXL
 
                     modyfInfo.NazwaPola = "LimitTerminowy"
                     modyfInfo.Wartosc = 0
-                    Dim obj As Object
                     Dim wynik As Integer = cdn_api.cdn_api.XLZmienPoleKntSQL(Sesja_XL, modyfInfo)
 
                     If wynik = 0 Then
@@ -482,7 +471,6 @@ Module JK_CDNXL
 
 
                     wynik = cdn_api.cdn_api.XLZamknijKontrahentaSQL(Sesja_XL, modyfInfo)
-                    obj = modyfInfo.OpisBledu
                     oo()
                 End If
 

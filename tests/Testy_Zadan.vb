@@ -123,7 +123,7 @@ Public Class Testy_Zadan
         Assert.Contains("Rejestr=ZAK Akronim=HURTOWNIA Data=80431 DataSpr=80431 DataVat=80431 RokVAT=2021 MiesiacVAT=3 Termin=80445 ", dokument)
         Assert.Contains("DokumentObcy=FV/1/21 Forma=10 Opis=Dokument pochodzący z pliku: ", dokument)
         Assert.Contains("StawkaPod=2300 FlagaVat=1 Rozliczac=1 DeklMiesiac=3 DeklRok=2021 FlagaNB=N Wartosc=100 WartoscVat=23", log.First(Function(l) l.StartsWith("XLDodajVAT")))
-        Assert.Contains("NazwaPola=MaxDniPoTerminie Wartosc=999 ", log.First(Function(l) l.StartsWith("XLZmienPoleKntSQL") And l.Contains("MaxDniPo")))
+        Assert.EndsWith("NazwaPola=MaxDniPoTerminie Wartosc=999", log.First(Function(l) l.StartsWith("XLZmienPoleKntSQL") And l.Contains("MaxDniPo")))
         ' The new contractor, with no Adres column set.
         Assert.Contains("Akronim=9876543210 NipE=9876543210 Nazwa1=Przedsiębiorstwo Handlowo-Usługowe Kowalski i Wspó Nazwa2=lnicy Spółka Jawna Oddział w Krakowie przy ulicy D Nazwa3=ługiej KodP=brak Miasto=brak Ulica=brak", log.First(Function(l) l.StartsWith("XLNowyKontrahent")))
         ' The row with net 0 gets no VAT entry: its close is refused and it is deleted.

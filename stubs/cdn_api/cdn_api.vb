@@ -126,7 +126,6 @@ Public Class XLModyfikacjaKntSQLInfo_20210
     Public GIDNumer As Integer
     Public NazwaPola As String
     Public Wartosc As String
-    Public OpisBledu As String
 End Class
 
 Public Class XLDokumentNagInfo_20210
