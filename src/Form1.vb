@@ -54,7 +54,7 @@ Public Class Form1
 
         ' If several companies share the configured name, the one with the highest Frm_GidNumer is
         ' used. With no match, NIP and the Gid values keep what they held before.
-        Dim DataTable_Firmy As DataTable = Tabela_Select(" top(1) Frm_GidFirma, Frm_GidNumer, Frm_NIP", "CDN.Firma", "(Frm_Nazwa1 = @Nazwa_Firmy)", " Frm_GidNumer DESC", False, 0, New SqlClient.SqlParameter("@Nazwa_Firmy", JK_Rejestry.Rejestr_Odczytaj("Nazwa firmy", False).ToString))
+        Dim DataTable_Firmy As DataTable = Tabela_Select(" top(1) Frm_GidFirma, Frm_GidNumer, Frm_NIP", "CDN.Firma", "(Frm_Nazwa1 = @Nazwa_Firmy)", " Frm_GidNumer DESC", False, 0, New SqlClient.SqlParameter("@Nazwa_Firmy", JK_Rejestry.Rejestr_Odczytaj("Nazwa firmy", False)))
         If DataTable_Firmy.Rows.Count > 0 Then
             ' Dashes and spaces are removed, e.g. "123-456-78-90" becomes "1234567890".
             JK_Rejestry.Rejestr_Zapisz("NIP", Replace(Replace(DataTable_Firmy.Rows(0).Item("Frm_NIP"), "-", ""), " ", ""), False)
@@ -135,7 +135,7 @@ Public Class Form1
 
         ' The comparison trims and ignores case, so " tak " counts as yes. Any other value turns
         ' the limit off.
-        JK_CDNXL.UstawiajLimit = If(JK_Rejestry.Rejestr_Odczytaj("Czy ustawiać limit kontrahenta <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", True, False)
+        JK_CDNXL.UstawiajLimit = If(JK_Rejestry.Rejestr_Odczytaj("Czy ustawiać limit kontrahenta <Tak/Nie>", False).Trim.ToUpper = "TAK", True, False)
 
     End Sub
 
@@ -228,7 +228,7 @@ Public Class Form1
                 If k8.Trim <> "" Then xfields = JK_Czy_Puste(xfields, " , ", True) & " [" & k8 & "] as [#K8]"
                 ' The demo version reads only the first 10 rows. The sheet name gets the "$"
                 ' suffix that the OLE DB Excel provider needs to address a whole worksheet.
-                x = "SELECT " & IIf(demo = True, " TOP  10 ", "") & xfields & "    FROM [" & JK_Rejestry.Rejestr_Odczytaj("Nazwa arkusza", False).ToString.Trim & "$] "
+                x = "SELECT " & IIf(demo = True, " TOP  10 ", "") & xfields & "    FROM [" & JK_Rejestry.Rejestr_Odczytaj("Nazwa arkusza", False).Trim & "$] "
                 ' Using closes the connection, and with it the file, also when the fill throws.
                 Using oConE As New OleDbConnection(sCon)
                     oConE.Open()

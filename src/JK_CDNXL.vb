@@ -86,7 +86,7 @@ Module JK_CDNXL
             .tryb = 2
             .GIDFirma = GidFirma_XL
 
-            .Rejestr = JK_Rejestry.Rejestr_Odczytaj("Rejestr VAT", False).ToString.Trim.ToUpper
+            .Rejestr = JK_Rejestry.Rejestr_Odczytaj("Rejestr VAT", False).Trim.ToUpper
 
 
             Dim _Czy_VAT As Boolean = True
@@ -123,7 +123,7 @@ Module JK_CDNXL
             .DokumentObcy = pom_tab_TraNag_row.Item("#k3") & ""
 
 
-            .Forma = JK_Rejestry.Rejestr_Odczytaj("Forma płatności <20 - przelew / 10 - gotówka>", False).ToString
+            .Forma = JK_Rejestry.Rejestr_Odczytaj("Forma płatności <20 - przelew / 10 - gotówka>", False)
             .Opis = "Dokument pochodzący z pliku: " & FileName
 
         End With
@@ -347,8 +347,8 @@ Module JK_CDNXL
 
             ' Both the process and My.Computer working directories are set to the XL path before
             ' logging in.
-            System.Environment.CurrentDirectory = JK_Rejestry.Rejestr_Odczytaj("Ścieżka do XL-a", False).ToString.Trim  'wymagane przez API
-            My.Computer.FileSystem.CurrentDirectory = JK_Rejestry.Rejestr_Odczytaj("Ścieżka do XL-a", False).ToString.Trim  'wymagane przez API
+            System.Environment.CurrentDirectory = JK_Rejestry.Rejestr_Odczytaj("Ścieżka do XL-a", False).Trim  'wymagane przez API
+            My.Computer.FileSystem.CurrentDirectory = JK_Rejestry.Rejestr_Odczytaj("Ścieżka do XL-a", False).Trim  'wymagane przez API
 
             ' Cleared so a failed login does not leave the previous session value.
             Sesja_XL = 0
@@ -522,11 +522,11 @@ Module JK_CDNXL
 
                 ' The name is split into three 50-character parts; text beyond 150 characters is
                 ' dropped.
-                .Nazwa1 = Mid("" & pom_tab_TraNag_row.Item("#k2"), 1, 50).ToString
+                .Nazwa1 = Mid("" & pom_tab_TraNag_row.Item("#k2"), 1, 50)
                 Kontrahent_Nazwa1 = .Nazwa1
 
-                .Nazwa2 = Mid("" & pom_tab_TraNag_row.Item("#k2"), 51, 50).ToString
-                .Nazwa3 = Mid("" & pom_tab_TraNag_row.Item("#k2"), 101, 50).ToString
+                .Nazwa2 = Mid("" & pom_tab_TraNag_row.Item("#k2"), 51, 50)
+                .Nazwa3 = Mid("" & pom_tab_TraNag_row.Item("#k2"), 101, 50)
 
                 ' Address parsing runs only when Form1.k5 is set. Otherwise, and for an empty
                 ' cell, all three fields get "brak".
