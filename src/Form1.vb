@@ -165,7 +165,7 @@ Public Class Form1
             ' or dane(1) will not be the database name.
             Dim dane() As String = wartosc.Split(";")  'dane(1) = nazwa bazy
 
-            Dim Connection_String_Baza_Integrated As String = "Data Source=" & _Serwer &
+            Dim Connection_String_Baza As String = "Data Source=" & _Serwer &
                                                        ";Initial Catalog=" & dane(1) & ";" &
                                                        IIf(_Serwer_Integrated_Security, "Integrated Security=True", "user id=" & _Serwer_User & ";password=" & _Serwer_Haslo).ToString
             ' Errors from closing the previous connection are swallowed, so switching databases
@@ -175,7 +175,7 @@ Public Class Form1
             Catch ex As Exception
             End Try
 
-            Connection_Baza = New System.Data.SqlClient.SqlConnection(Connection_String_Baza_Integrated)
+            Connection_Baza = New System.Data.SqlClient.SqlConnection(Connection_String_Baza)
             Connection_Baza.Open()
             Tabela_WykonajPolecenie_Baza_Command = New System.Data.SqlClient.SqlCommand
             Tabela_WykonajPolecenie_Baza_Command.Connection = Connection_Baza
