@@ -208,7 +208,7 @@ Public Class Form1
         If OpenFileDialog1.FileName <> "*.xls" And OpenFileDialog1.FileName <> "*.xlsx" Then
             JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
             Try
-                Dim nazwa_pliku As String = OpenFileDialog1.FileName
+                JK_CDNXL.FileName = OpenFileDialog1.FileName
                 JK_CDNXL._DataTable = New DataTable
                 ' HDR=Yes takes the first sheet row as column names, which the configured names
                 ' k1..k8 must match. IMEX=1 reads mixed-type columns as text.

@@ -121,7 +121,7 @@ Public Class Testy_Zadan
         Dim dokument As String = log.First(Function(l) l.StartsWith("XLNowyDokument"))
         Assert.Contains("Typ=2033 ", dokument)
         Assert.Contains("Rejestr=ZAK Akronim=HURTOWNIA Data=80431 DataSpr=80431 DataVat=80431 RokVAT=2021 MiesiacVAT=3 Termin=80445 ", dokument)
-        Assert.Contains("DokumentObcy=FV/1/21 Forma=10 Opis=Dokument pochodzący z pliku: ", dokument)
+        Assert.Contains("DokumentObcy=FV/1/21 Forma=10 Opis=Dokument pochodzący z pliku: " & Path.Combine(Folder_Testow, "testy.xlsx"), dokument)
         Assert.Contains("StawkaPod=2300 FlagaVat=1 Rozliczac=1 DeklMiesiac=3 DeklRok=2021 FlagaNB=N Wartosc=100 WartoscVat=23", log.First(Function(l) l.StartsWith("XLDodajVAT")))
         Assert.EndsWith("NazwaPola=MaxDniPoTerminie Wartosc=999", log.First(Function(l) l.StartsWith("XLZmienPoleKntSQL") And l.Contains("MaxDniPo")))
         ' The new contractor, with no Adres column set.
